@@ -175,7 +175,7 @@ L1:
                 btnDial.Height = 22
             ' With less than a button's width of room to the right, the button overlaps the
             ' right end of the field instead.
-            Case Ctl.Parent.Right - Ctl.Right < btnDial.Width
+            Case Ctl.Parent.ClientSize.Width - Ctl.Right < btnDial.Width
                 btnDial.Location = New Point(Ctl.Left + Ctl.Width - btnDial.Width + 1, Ctl.Top - 3)
             Case Else
                 btnDial.Location = New Point(Ctl.Left + Ctl.Width, Ctl.Top - 1)
