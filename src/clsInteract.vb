@@ -270,8 +270,9 @@ L1:
 
         ' Depth-first search. A match among direct children returns at once. A match deeper
         ' down sets bFound, but the loop goes on, so same-named controls in other branches can
-        ' also get buttons.
-        For Each js As Control In comp.Controls
+        ' also get buttons. A copy is walked, as a button placed on an ancestor joins a
+        ' collection that is being walked.
+        For Each js As Control In comp.Controls.Cast(Of Control).ToArray()
             iCnt += 1
             If UCase(js.Name) = sCtlName Then
                 ActivateControl(js)
