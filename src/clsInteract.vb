@@ -223,6 +223,7 @@ L1:
             For Each js In dv.Controls
                 If TypeOf js Is Button Then
                     dv.Controls.Remove(js)
+                    js.Dispose()
                     Exit For
                 End If
             Next
