@@ -34,6 +34,7 @@ Public Class btnDial
         Dim cpyData As CopyData
 
         If Me.Tag IsNot Nothing Then sText = "Dial(" & Me.Tag.text & ")"
+        If sText Is Nothing Then Exit Sub
 
         hWnd = FindWindow(0, "Phone Splash Screen")
         If hWnd = 0 Then Exit Sub
