@@ -30,11 +30,11 @@ Public Class clsInteract
     ''' other methods.
     ''' </summary>
     Shared Function initializeForm(ByVal hWnd As IntPtr, ByVal sPacket As String) As String
-        On Error GoTo L0
-        GoTo L1
-L0:         DealError(Err().Description & "  @  clsInteract.initializeForm")
+        On Error GoTo ErrorHandler
+        GoTo Start
+ErrorHandler: DealError(Err().Description & "  @  clsInteract.initializeForm")
         Resume Next
-L1:
+Start:
         If Len(sPacket) = 0 Then Return "NOPACKET"
 
         Dim pXML As dbPacket
@@ -55,11 +55,11 @@ L1:
     ''' </summary>
     Shared Function interrogateControl(ByVal hWnd As IntPtr, ByVal sPacket As String) As String
         Dim pRet As dbPacket
-        On Error GoTo L0
-        GoTo L1
-L0:         DealError(Err().Description & "  @  clsInteract.interrogateControl")
+        On Error GoTo ErrorHandler
+        GoTo Start
+ErrorHandler: DealError(Err().Description & "  @  clsInteract.interrogateControl")
         Resume Next
-L1:
+Start:
         Dim pXML As dbPacket
         Dim isConf As NetDialer.clsInteract
 
@@ -72,11 +72,11 @@ L1:
     End Function
 
     Sub New(ByVal hWnd As IntPtr, ByVal Packet As dbPacket)
-        On Error GoTo L0
-        GoTo L1
-L0:         DealError(Err().Description & "  @  clsInteract.New")
+        On Error GoTo ErrorHandler
+        GoTo Start
+ErrorHandler: DealError(Err().Description & "  @  clsInteract.New")
         Resume Next
-L1:
+Start:
         m_hWnd = hWnd
         ' Control.FromHandle gives Nothing for handles that are not managed controls here.
         ' Activate and Interrogate check for that.
@@ -85,11 +85,11 @@ L1:
     End Sub
 
     Function Activate(ByVal Packet As dbPacket) As String
-        On Error GoTo L0
-        GoTo L1
-L0:         DealError(Err().Description & "  @  clsInteract.Activate")
+        On Error GoTo ErrorHandler
+        GoTo Start
+ErrorHandler: DealError(Err().Description & "  @  clsInteract.Activate")
         Resume Next
-L1:
+Start:
         Dim bFound As Boolean = False
         Dim oFrm As Form
         oFrm = TryCast(m_Window, Form)
@@ -112,11 +112,11 @@ L1:
     End Function
 
     Sub ActivateControl(ByVal Ctl As Control)
-        On Error GoTo L0
-        GoTo L1
-L0:         DealError(Err().Description & "  @  clsInteract.ActivateControl")
+        On Error GoTo ErrorHandler
+        GoTo Start
+ErrorHandler: DealError(Err().Description & "  @  clsInteract.ActivateControl")
         Resume Next
-L1:
+Start:
         Dim cProGroup As String = UCase(Ctl.ProductName)
         Dim cConName As String = UCase(Ctl.Name)
         Dim cFrmName As String = UCase(Ctl.FindForm.Name)
@@ -194,11 +194,11 @@ L1:
         sender.BringToFront()
     End Sub
     Sub ActivateGridView(ByVal dv As DataGridView)
-        On Error GoTo L0
-        GoTo L1
-L0:         DealError(Err().Description & "  @  clsInteract.ActivateGridView")
+        On Error GoTo ErrorHandler
+        GoTo Start
+ErrorHandler: DealError(Err().Description & "  @  clsInteract.ActivateGridView")
         Resume Next
-L1:
+Start:
         'exit if not our grid
         If UCase(dv.Name) <> "DATAGRIDVIEWCONTACT" Then Return
         'exit if the parent isn't "panelContact" - this is to prevent multiple load errors in contacts tab
@@ -211,11 +211,11 @@ L1:
     End Sub
 
     Sub ActivateGridView2(ByVal sender As Object, ByVal e As System.EventArgs)
-        On Error GoTo L0
-        GoTo L1
-L0:         DealError(Err().Description & "  @  clsInteract.ActivateGridView2")
+        On Error GoTo ErrorHandler
+        GoTo Start
+ErrorHandler: DealError(Err().Description & "  @  clsInteract.ActivateGridView2")
         Resume Next
-L1:
+Start:
         Dim dv As DataGridView = sender
 
         'remove all previous buttons from gridview
@@ -261,11 +261,11 @@ L1:
     Function SetControl(ByVal comp As Control, ByVal sCtlName As String) As Boolean
         Dim bFound As Boolean
         Dim iCnt As Integer
-        On Error GoTo L0
-        GoTo L1
-L0:         DealError(Err().Description & "  @  clsInteract.SetControl")
+        On Error GoTo ErrorHandler
+        GoTo Start
+ErrorHandler: DealError(Err().Description & "  @  clsInteract.SetControl")
         Resume Next
-L1:
+Start:
 
         sCtlName = UCase(sCtlName)
 
@@ -290,11 +290,11 @@ L1:
     End Function
 
     Function Interrogate() As dbPacket
-        On Error GoTo L0
-        GoTo L1
-L0:         DealError(Err().Description & "  @  clsInteract.Interrogate")
+        On Error GoTo ErrorHandler
+        GoTo Start
+ErrorHandler: DealError(Err().Description & "  @  clsInteract.Interrogate")
         Resume Next
-L1:
+Start:
 
         Dim sPath As String = ""
         Dim pParent As Control
