@@ -39,14 +39,11 @@ Start:
 
         Dim pXML As dbPacket
         Dim isConf As NetDialer.clsInteract
-        Dim sResult As String
 
         pXML = UCDatabase.StringToPacket(sPacket)
 
         isConf = New NetDialer.clsInteract(hWnd, pXML)
-        sResult = isConf.Activate(pXML)
-
-        Return sResult
+        Return isConf.Activate(pXML)
     End Function
 
     ''' <summary>
@@ -68,7 +65,7 @@ Start:
         pRet = isConf.Interrogate()
         If pRet Is Nothing Then Return ""
 
-        Return pRet.OuterXml.ToString()
+        Return pRet.OuterXml
     End Function
 
     Sub New(ByVal hWnd As IntPtr, ByVal Packet As dbPacket)
@@ -118,8 +115,6 @@ ErrorHandler: DealError(Err().Description & "  @  clsInteract.ActivateControl")
         Resume Next
 Start:
         Dim cProGroup As String = UCase(Ctl.ProductName)
-        Dim cConName As String = UCase(Ctl.Name)
-        Dim cFrmName As String = UCase(Ctl.FindForm.Name)
         Dim cProName As String = UCase(Ctl.FindForm.ProductName)
         ' Grids get one button per row instead of a single button beside the control.
         If TypeOf Ctl Is DataGridView Then
@@ -260,7 +255,6 @@ Start:
 
     Function SetControl(ByVal comp As Control, ByVal sCtlName As String) As Boolean
         Dim bFound As Boolean
-        Dim iCnt As Integer
         On Error GoTo ErrorHandler
         GoTo Start
 ErrorHandler: DealError(Err().Description & "  @  clsInteract.SetControl")
@@ -274,7 +268,6 @@ Start:
         ' also get buttons. A copy is walked, as a button placed on an ancestor joins a
         ' collection that is being walked.
         For Each js As Control In comp.Controls.Cast(Of Control).ToArray()
-            iCnt += 1
             If UCase(js.Name) = sCtlName Then
                 ActivateControl(js)
                 Return True
@@ -350,7 +343,7 @@ Start:
     Public Shared Sub btnDial_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Any failure ends the click silently.
         On Error Resume Next
-        Dim sText, sNumber As String
+        Dim sText As String
         Dim hWnd As Integer
         Dim procid As Integer
         Dim cpyData As CopyData
