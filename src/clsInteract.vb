@@ -38,12 +38,12 @@ Start:
         If Len(sPacket) = 0 Then Return "NOPACKET"
 
         Dim pXML As dbPacket
-        Dim isConf As NetDialer.clsInteract
+        Dim oInteract As clsInteract
 
         pXML = UCDatabase.StringToPacket(sPacket)
 
-        isConf = New NetDialer.clsInteract(hWnd, pXML)
-        Return isConf.Activate(pXML)
+        oInteract = New clsInteract(hWnd, pXML)
+        Return oInteract.Activate(pXML)
     End Function
 
     ''' <summary>
@@ -58,11 +58,11 @@ ErrorHandler: DealError(Err().Description & "  @  clsInteract.interrogateControl
         Resume Next
 Start:
         Dim pXML As dbPacket
-        Dim isConf As NetDialer.clsInteract
+        Dim oInteract As clsInteract
 
         pXML = UCDatabase.StringToPacket(sPacket)
-        isConf = New NetDialer.clsInteract(hWnd, pXML)
-        pRet = isConf.Interrogate()
+        oInteract = New clsInteract(hWnd, pXML)
+        pRet = oInteract.Interrogate()
         If pRet Is Nothing Then Return ""
 
         Return pRet.OuterXml
