@@ -215,10 +215,10 @@ Start:
 
         'remove all previous buttons from gridview
         For i As Integer = 1 To 10
-            For Each js In dv.Controls
-                If TypeOf js Is Button Then
-                    dv.Controls.Remove(js)
-                    js.Dispose()
+            For Each oCtl In dv.Controls
+                If TypeOf oCtl Is Button Then
+                    dv.Controls.Remove(oCtl)
+                    oCtl.Dispose()
                     Exit For
                 End If
             Next
@@ -229,10 +229,10 @@ Start:
         ' Only the first three rows are considered.
         For i As Integer = 0 To Math.Min(2, dv.Rows.Count - 1)
             Dim rw As DataGridViewRow = dv.Rows(i)
-            Dim ctl As DataGridViewCell
-            ctl = rw.Cells(0)
+            Dim oCell As DataGridViewCell
+            oCell = rw.Cells(0)
             ' Upper-cases the label cell in place, which also changes what the grid shows.
-            ctl.Value = UCase(ctl.Value)
+            oCell.Value = UCase(oCell.Value)
             Select Case rw.Cells(0).Value
                 Case "HOME:", "WORK:", "MOBILE:"
                     Dim btnDial As New Button
@@ -267,13 +267,13 @@ Start:
         ' down sets bFound, but the loop goes on, so same-named controls in other branches can
         ' also get buttons. A copy is walked, as a button placed on an ancestor joins a
         ' collection that is being walked.
-        For Each js As Control In comp.Controls.Cast(Of Control).ToArray()
-            If UCase(js.Name) = sCtlName Then
-                ActivateControl(js)
+        For Each oCtl As Control In comp.Controls.Cast(Of Control).ToArray()
+            If UCase(oCtl.Name) = sCtlName Then
+                ActivateControl(oCtl)
                 Return True
             End If
-            If js.Controls.Count > 0 Then
-                If SetControl(js, sCtlName) = True Then
+            If oCtl.Controls.Count > 0 Then
+                If SetControl(oCtl, sCtlName) = True Then
                     bFound = True
                 End If
             End If
@@ -319,14 +319,14 @@ Start:
         ' whose vertical span overlaps it. Of these, the nearest one (greatest Left) is
         ' chosen.
         If pForm IsNot Nothing And (TypeOf m_Window Is TextBox Or TypeOf m_Window Is ComboBox) Then
-            For Each js As Control In m_Window.Parent.Controls
-                If TypeOf js Is Label Then
-                    If js.Left < m_Window.Left Then
-                        If js.Bottom > m_Window.Top And js.Top < m_Window.Bottom Then
+            For Each oCtl As Control In m_Window.Parent.Controls
+                If TypeOf oCtl Is Label Then
+                    If oCtl.Left < m_Window.Left Then
+                        If oCtl.Bottom > m_Window.Top And oCtl.Top < m_Window.Bottom Then
                             If pLabel Is Nothing Then
-                                pLabel = js
+                                pLabel = oCtl
                             Else
-                                If js.Left > pLabel.Left Then pLabel = js
+                                If oCtl.Left > pLabel.Left Then pLabel = oCtl
                             End If
                         End If
                     End If
