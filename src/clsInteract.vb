@@ -242,7 +242,7 @@ Start:
                     AddHandler btnDial.Click, AddressOf btnDial_Click
                     ' The button is right-aligned in the grid and placed one row height per
                     ' index. With 22-pixel rows, the third row's button sits at y = 44.
-                    btnDial.Location = New Point(dv.Width - 21, rw.Height * i)
+                    btnDial.Location = New Point(dv.Width - btnDial.Width, rw.Height * i)
                     ' The number comes from the second cell of the row.
                     btnDial.Tag = dv.Rows(i).Cells(1)
                     btnDial.TabIndex = dv.TabIndex + 1
